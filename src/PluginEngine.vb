@@ -128,7 +128,7 @@ Public Class PluginEngine
             Dim ass(8) As Assembly
             Dim obj(8) As Object
             Dim aInterface(8) As Check_Plugin
-            Dim oPluginFullFileName As String
+            Dim oPluginFullFileName As String = "D:\HealthMonitor_3.0\Checks\CheckDisk\bin\CheckDisk.dll"
 
             Dim i As Integer = 0
             Dim oTypeName As String = "HM_Plugin.CheckPlugin"

@@ -56,6 +56,6 @@ Public Class RegistryTests
 
         IO.File.Copy(stub, fixedPath)
         Assert.True(engine.LoadPluginsMultiInstance())
-        Assert.Single(added)
+        Assert.Equal({"D:\HealthMonitor_3.0\Checks\CheckDisk\bin\CheckDisk.dll|HM_Plugin.CheckPlugin"}, added)
     End Sub
 End Class

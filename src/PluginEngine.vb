@@ -62,6 +62,7 @@ Public Class PluginEngine
                     RaiseEvent pluginNotAdded(oPluginFullFileName, oTypeName)
                 End Try
             Next
+            rkMyCompany.Close()
             ' True only means the key was read; whether each plugin loaded is reported through
             ' the events.
             LoadPlugins = True
@@ -95,12 +96,14 @@ Public Class PluginEngine
                         CType(Activator.CreateInstanceFrom(oPluginFullFileName,
                         oTypeName).Unwrap, Check_Plugin)
 
+                        rkMyCompany.Close()
                         Return objPlugin.FieldsList
                     Catch ex As Exception
                         RaiseEvent pluginNotAdded(oPluginFullFileName, oTypeName)
                     End Try
                 End If
             Next
+            rkMyCompany.Close()
 
         Catch ex As Exception
 
@@ -134,6 +137,7 @@ Public Class PluginEngine
             Dim oTypeName As String = "HM_Plugin.CheckPlugin"
             Dim rkMyCompany As RegistryKey
             rkMyCompany = Registry.LocalMachine.OpenSubKey("Software\\HealthMonitor\\Plugins\\")
+            If rkMyCompany IsNot Nothing Then rkMyCompany.Close()
 
             Dim myAssembly As Assembly = Assembly.LoadFrom("D:\HealthMonitor_3.0\Checks\CheckDisk\bin\CheckDisk.dll")
             Dim o1 As Object = myAssembly.CreateInstance("HM_Plugin.CheckPlugin")

@@ -5,8 +5,9 @@ Imports PluginMGMT
 
 ' Every case that touches the registry key lives here, so none run in parallel.
 Public Class RegistryTests
-    ' Spelt as PluginEngine spells it: Mono caches an open key by its spelling.
-    Const Key = "Software\\HealthMonitor\\Plugins\\"
+    ' Spelt unlike PluginEngine's path: under Mono a key that is left open stays readable
+    ' through that spelling after this one deletes it.
+    Const Key = "Software\HealthMonitor\Plugins"
     Const Missing = "/nowhere/Missing.dll"
     ReadOnly stub As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CheckDisk.dll")
     ReadOnly added As New List(Of String), notAdded As New List(Of String)
@@ -35,16 +36,20 @@ Public Class RegistryTests
         Assert.Equal({"DiskC", "DiskD"}, engine.plugins.toArray().Select(Function(p) p.Name).OrderBy(Function(n) n))
         Assert.Equal({stub & "|HM_Plugin.CheckPlugin", stub & "|HM_Plugin.CheckPlugin"}, added)
         Assert.Equal({Missing & "|HM_Plugin.CheckPlugin"}, notAdded)
+        Registry.LocalMachine.DeleteSubKeyTree(Key)
+        Assert.False(engine.LoadPlugins())
     End Sub
 
     <Fact>
     Public Sub LoadPluginTableFieldsReturnsTheRegisteredPluginsFields()
         Assert.Null(engine.LoadPluginTableFields("DiskC"))
         Register()
-        Assert.Equal(New CheckPlugin().FieldsList, engine.LoadPluginTableFields("DiskC"))
         Assert.Null(engine.LoadPluginTableFields("Other"))
         Assert.Null(engine.LoadPluginTableFields("Missing"))
         Assert.Equal({Missing & "|HM_Plugin.CheckPlugin"}, notAdded)
+        Assert.Equal(New CheckPlugin().FieldsList, engine.LoadPluginTableFields("DiskC"))
+        Registry.LocalMachine.DeleteSubKeyTree(Key)
+        Assert.Null(engine.LoadPluginTableFields("DiskC"))
     End Sub
 
     <Fact>
@@ -55,7 +60,10 @@ Public Class RegistryTests
         Assert.False(engine.LoadPluginsMultiInstance())
 
         IO.File.Copy(stub, fixedPath)
+        Register()
         Assert.True(engine.LoadPluginsMultiInstance())
         Assert.Equal({"D:\HealthMonitor_3.0\Checks\CheckDisk\bin\CheckDisk.dll|HM_Plugin.CheckPlugin"}, added)
+        Registry.LocalMachine.DeleteSubKeyTree(Key)
+        Assert.False(engine.LoadPlugins())
     End Sub
 End Class

@@ -44,7 +44,6 @@ Public Class PluginEngine
                 ' pluginNotAdded and the loop goes on.
                 Try
                     ' Create an instance of the plugin using the interface. 
-                    Dim p1 As System.Runtime.Remoting.ObjectHandle
                     ' The cast fails, and is caught, when the loaded type does not implement
                     ' Check_Plugin.
                     Dim objPlugin As Check_Plugin =
@@ -91,7 +90,6 @@ Public Class PluginEngine
 
                     Try
                         ' Create an instance of the plugin using the interface. 
-                        Dim p1 As System.Runtime.Remoting.ObjectHandle
                         Dim objPlugin As Check_Plugin =
                         CType(Activator.CreateInstanceFrom(oPluginFullFileName,
                         oTypeName).Unwrap, Check_Plugin)
@@ -128,12 +126,8 @@ Public Class PluginEngine
     Public Function LoadPluginsMultiInstance() As Boolean
 
         Try
-            Dim ass(8) As Assembly
-            Dim obj(8) As Object
-            Dim aInterface(8) As Check_Plugin
             Dim oPluginFullFileName As String = "D:\HealthMonitor_3.0\Checks\CheckDisk\bin\CheckDisk.dll"
 
-            Dim i As Integer = 0
             Dim oTypeName As String = "HM_Plugin.CheckPlugin"
             Dim rkMyCompany As RegistryKey
             rkMyCompany = Registry.LocalMachine.OpenSubKey("Software\\HealthMonitor\\Plugins\\")

@@ -33,12 +33,10 @@ Public Class PluginEngine
             ' OpenSubKey returns Nothing when the key is absent, so GetValueNames then throws
             ' and the outer Catch returns False.
             rkMyCompany = Registry.LocalMachine.OpenSubKey("Software\\HealthMonitor\\Plugins\\")
-            Dim regVal As Object
 
             ' Loop to retrieve keys/values.
             For Each sPlugName As String In rkMyCompany.GetValueNames
-                regVal = rkMyCompany.GetValue(sPlugName)
-                oPluginFullFileName = regVal
+                oPluginFullFileName = rkMyCompany.GetValue(sPlugName)
 
                 ' Each plugin has its own Try, so one bad path or type only raises
                 ' pluginNotAdded and the loop goes on.
@@ -80,13 +78,11 @@ Public Class PluginEngine
             Dim oTypeName As String = "HM_Plugin.CheckPlugin"
             Dim rkMyCompany As RegistryKey
             rkMyCompany = Registry.LocalMachine.OpenSubKey("Software\\HealthMonitor\\Plugins\\")
-            Dim regVal As Object
 
             ' Loop to retrieve keys/values.
             For Each sPlugName As String In rkMyCompany.GetValueNames
                 If sPlugName = pluginName Then
-                    regVal = rkMyCompany.GetValue(sPlugName)
-                    oPluginFullFileName = regVal
+                    oPluginFullFileName = rkMyCompany.GetValue(sPlugName)
 
                     Try
                         ' Create an instance of the plugin using the interface. 

@@ -129,15 +129,15 @@ Public Class PluginEngine
             rkMyCompany = Registry.LocalMachine.OpenSubKey("Software\\HealthMonitor\\Plugins\\")
             If rkMyCompany IsNot Nothing Then rkMyCompany.Close()
 
-            Dim myAssembly As Assembly = Assembly.LoadFrom("D:\HealthMonitor_3.0\Checks\CheckDisk\bin\CheckDisk.dll")
-            Dim o1 As Object = myAssembly.CreateInstance("HM_Plugin.CheckPlugin")
+            Dim myAssembly As Assembly = Assembly.LoadFrom(oPluginFullFileName)
+            Dim o1 As Object = myAssembly.CreateInstance(oTypeName)
 
             Dim oPlugin As Check_Plugin = DirectCast(o1, Check_Plugin)
 
             ' LoadFrom on an already loaded path returns the same assembly, so o1 and o2 are
             ' separate instances of one type.
-            Dim myAssembly2 As Assembly = Assembly.LoadFrom("D:\HealthMonitor_3.0\Checks\CheckDisk\bin\CheckDisk.dll")
-            Dim o2 As Object = myAssembly2.CreateInstance("HM_Plugin.CheckPlugin")
+            Dim myAssembly2 As Assembly = Assembly.LoadFrom(oPluginFullFileName)
+            Dim o2 As Object = myAssembly2.CreateInstance(oTypeName)
 
             Dim oPlugin2 As Check_Plugin = DirectCast(o2, Check_Plugin)
             oPlugin2.Name = "222"
